@@ -196,7 +196,8 @@ Public Class PP_RadResultView
                     rptTest.DataBind()
                 End If
             End If
-            btnview.Style.Remove("display")
+            ' Shown as a block: under Mono, Style.Remove leaves the rendered style as it was
+            btnview.Style.Item("display") = "block"
         End If
         _genFun.RunScript(Me, "SetBackground('" & HttpUtility.JavaScriptStringEncode(strBmcSlno) & "');", False)
 
@@ -238,7 +239,7 @@ Public Class PP_RadResultView
         End If
     End Sub
 
-    Protected Sub cmbPatient_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbPatient.SelectedIndexChanged
+    Protected Sub cmbPatient_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbPatient.SelectedIndexChanged, cmbPttype.SelectedIndexChanged
         ClearControls()
         FillRepeater()
         _genFun.RunScript(Me, "LoadFirst();", False)

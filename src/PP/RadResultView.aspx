@@ -13,6 +13,39 @@
     <script type="text/javascript" src="../jqueryui/js/jquery-1.9.0.js"></script>
     <script src="js/jquery-ui-1.10.0.custom.js" type="text/javascript"></script>
     <link href="CSS/jquery-ui-1.10.0.custom.css" rel="stylesheet" type="text/css" />
+    <script type="text/javascript">
+        $(function () {
+            SetDataTable();
+            LoadFirst();
+        });
+        function SetDataTable() {
+            $("#tblList tr").off("click").on("click", function () {
+                var row = $(this);
+                $("#hidbmslno").val(row.find("input[id*='hidbmcslno']").val());
+                $("#hidbmno").val($.trim(row.find(".ActionButton").text()));
+                $("#hidbmddt").val($.trim(row.find("td").eq(2).text()));
+                $("#hidptname").val(row.find("input[id*='hidptname']").val());
+                $("#btnbind").click();
+            });
+            $("#btnview .active_tog").off("click").on("click", function () {
+                $("#btnpreview").click();
+            });
+        }
+        function SetBackground(slno) {
+            $("#tblList tr").removeClass("active_tog").filter(function () {
+                return $(this).find("input[id*='hidbmcslno']").val() == slno;
+            }).addClass("active_tog");
+        }
+        function LoadFirst() {
+            setTimeout(function () { $("#tblList tr:first").click(); }, 0);
+        }
+        function ShowMessage() {
+            $("#divMessage").show();
+        }
+        function PrintPreview(url) {
+            window.open(url, "_blank");
+        }
+    </script>
     <style type="text/css">
         .set_add
         {
@@ -211,6 +244,7 @@
                 <input type="hidden" runat="server" id="hidptname" />
                 <asp:Repeater ID="rptList" runat="server">
                     <HeaderTemplate>
+                        <table id="tblList" width="100%">
                     </HeaderTemplate>
                     <ItemTemplate>
                         <tr bgcolor="#fcfcfc">
@@ -289,6 +323,7 @@
 
                 <asp:Repeater ID="rptTest" runat="server">
                     <HeaderTemplate>
+                        <table id="tblTest" width="100%">
                     </HeaderTemplate>
                     <ItemTemplate>
                         <tr bgcolor="#fcfcfc">
