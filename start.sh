@@ -20,7 +20,7 @@ cp "$top/node_modules/jquery/jquery.js" "$top/src/jqueryui/js/jquery-1.9.0.js"
 dotnet build "$top/src/App.vbproj" -nologo -v quiet
 
 pkill -f fastcgi-mono-server4 || true
-[ -f "$run/nginx.pid" ] && nginx -c "$run/nginx.conf" -s stop 2>/dev/null || true
+pkill -f 'nginx -c .*/\.run/nginx\.conf' || true
 PATH="$top/stubs:$PATH" setsid fastcgi-mono-server4 /applications=/:"$top/src" /socket=tcp:127.0.0.1:9000 >"$run/mono.log" 2>&1 &
 cat >"$run/nginx.conf" <<CONF
 pid $run/nginx.pid;
