@@ -21,6 +21,7 @@ dotnet build "$top/src/App.vbproj" -nologo -v quiet
 
 pkill -f fastcgi-mono-server4 || true
 pkill -f 'nginx -c .*/\.run/nginx\.conf' || true
+sleep 1
 PATH="$top/stubs:$PATH" setsid fastcgi-mono-server4 /applications=/:"$top/src" /socket=tcp:127.0.0.1:9000 >"$run/mono.log" 2>&1 &
 cat >"$run/nginx.conf" <<CONF
 pid $run/nginx.pid;
