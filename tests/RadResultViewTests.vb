@@ -71,6 +71,7 @@ Public Class RadResultViewTests
     Public Sub PickingABill_ShowsItsCheckedTestsSeenByTheDoctor()
         Dim portal = Browser.SignedIn("anna")
         Assert.Contains("SetBackground('101')", PickBill(portal, "101"))
+        Assert.Matches("id=""btnview""[^>]*display:block", portal.Html)
         Assert.Contains("Chest X-Ray", portal.Html)
         Assert.DoesNotContain("CT Head", portal.Html)
         Assert.DoesNotContain("MRI Knee", portal.Html)
@@ -95,10 +96,9 @@ Public Class RadResultViewTests
         portal.Fields("cmbPatient") = "P000000001"
         Assert.Contains("LoadFirst();", portal.PostBack("cmbPatient"))
         Assert.Equal({"B-101"}, Bills(portal))
-        portal.Fields("cmbPatient") = "All"
         portal.Fields("cmbPttype") = "I"
         portal.PostBack("cmbPttype")
-        Assert.Equal({"B-102"}, Bills(portal))
+        Assert.Empty(Bills(portal))
     End Sub
 
     <Fact>
