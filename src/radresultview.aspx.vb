@@ -98,7 +98,8 @@ Public Class PP_RadResultView
             Dim _bizPortal As New PortalUserBLL
             Dim _dtPatientData As New DataTable
             _dtPatientData = _bizPortal.GetLinkedPatients(CType(Session.Item("PortalUserCode"), Long))
-            If _dtPatientData.Rows.Count > 0 Then
+            cmbPatient.Items.Clear()
+            If _dtPatientData.Select("PPN_ACTIVE=1").Length > 0 Then
                 Dim _dtView As DataTable = _dtPatientData.Select("PPN_ACTIVE=1").CopyToDataTable
 
                 cmbPatient.DataSource = _dtView
@@ -295,6 +296,9 @@ Public Class PP_RadResultView
                     _genFun.RunScript(Me, "LoadFirst();", False)
                     _genFun.RunScript(Me, "SetDataTable();" & "SetBackground('" & HttpUtility.JavaScriptStringEncode(hidbmslno.Value.Trim.ToString) & "')", False)
 
+                Else
+                    Session.Item("HoCode") = _prevHospital
+                    cmbHospital.SelectedValue = _prevHospital
                 End If
             Else
                 FillPatient()

@@ -1,6 +1,7 @@
 Imports Npgsql
 
-' The rows that the tests read: two active hospitals and an inactive one, a user linked to patients at City Hospital.
+' The rows that the tests read: two active hospitals and an inactive one, a user linked to patients at City Hospital,
+' and two users already at Town Hospital: dora under her own code there, eve with another password.
 Public Class PortalData
     Public Const Connection = "Host=127.0.0.1;Database=radresult;Username=radresult;Password=radresult"
 
@@ -8,9 +9,10 @@ Public Class PortalData
         Query("TRUNCATE hospital, portal_settings, portal_user, patient, portal_patient_link, bill, rad_result, portal_result_view;
             INSERT INTO hospital VALUES ('H1', 'City Hospital', 'Y', 'LB1'), ('H2', 'Town Hospital', 'Y', 'LB2'), ('H3', 'Old Hospital', 'N', '');
             INSERT INTO portal_settings VALUES ('H1', 'N', 'Y'), ('H2', 'Y', 'N');
-            INSERT INTO portal_user (pun_code, ho_code, username, password, pt_no) VALUES (1, 'H1', 'anna', 'secret', 'P000000001'), (2, 'H1', 'cara', 'secret', 'P000000003');
+            INSERT INTO portal_user (pun_code, ho_code, username, password, pt_no) VALUES (1, 'H1', 'anna', 'secret', 'P000000001'),
+                (3, 'H1', 'dora', 'secret', 'P000000002'), (4, 'H2', 'dora', 'secret', 'P000000002'), (5, 'H1', 'eve', 'secret', 'P000000002'), (5, 'H2', 'eve', 'other', 'P000000002');
             INSERT INTO patient VALUES ('P000000001', 'Anna Roy'), ('P000000002', 'Ben Roy'), ('P000000003', 'Cara Roy');
-            INSERT INTO portal_patient_link VALUES (1, 'P000000001', 1), (1, 'P000000002', 1), (1, 'P000000003', 0), (1, 'M123', 1), (2, 'P000000003', 0);
+            INSERT INTO portal_patient_link VALUES (1, 'P000000001', 1), (1, 'P000000002', 1), (1, 'P000000003', 0), (1, 'M123', 1), (3, 'P000000002', 1);
             INSERT INTO bill VALUES (101, 'B-101', '2026-01-05', 'P000000001', 'OP', 'H1'), (102, 'B-102', '2026-02-10', 'P000000002', 'IP', 'H1'),
                 (103, 'B-103', '2026-03-01', 'P000000003', 'OP', 'H1'), (104, 'B-104', '2026-04-01', 'P000000001', 'OP', 'H2');
             INSERT INTO rad_result (bmc_slno, bmc_cnt, pd_code, pdc_desc, scan_entered, scan_checked, scan_doctorview, report) VALUES
@@ -118,14 +120,31 @@ Public Class RadResultViewTests
         Assert.Equal({"B-104"}, Bills(portal))
         PickBill(portal, "104")
         Assert.Contains("CT Chest", portal.Html)
+        ' No patients linked there: the list is emptied
+        portal = Browser.SignedIn("dora")
+        portal.Fields("cmbHospital") = "H2"
+        portal.PostBack("cmbHospital")
+        Assert.DoesNotContain("Ben Roy", portal.Html)
+        ' Credentials refused there: the page stays at the hospital it was at
+        portal = Browser.SignedIn("eve")
+        portal.Fields("cmbHospital") = "H2"
+        portal.PostBack("cmbHospital")
+        Assert.Contains("<option selected=""selected"" value=""H1"">", portal.Html)
     End Sub
 
     <Fact>
-    Public Sub AFaultWhileLoadingPatients_IsLogged_AndThePageStillOpens()
+    Public Sub AFaultWhileLoadingHospitals_IsLogged_AndThePageStillOpens()
         Dim log = Path.Combine(AppContext.BaseDirectory, "../../../../src/App_Data/ErrorLog.txt")
         Dim before = If(File.Exists(log), File.ReadAllText(log).Length, 0)
-        Dim portal = Browser.SignedIn("cara")
-        Assert.Contains("Radiology Result View", portal.Html)
-        Assert.Contains("Method : FillPatient", File.ReadAllText(log).Substring(before))
+        Dim portal = Browser.SignedIn("anna")
+        ' No hospitals left in the database
+        PortalData.Query("TRUNCATE hospital CASCADE")
+        Try
+            portal.Open("RadResultView.aspx")
+            Assert.Contains("Radiology Result View", portal.Html)
+        Finally
+            Dim fixtureRowsAgain As New PortalData
+        End Try
+        Assert.Contains("Method : LoadHospital", File.ReadAllText(log).Substring(before))
     End Sub
 End Class
