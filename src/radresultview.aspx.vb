@@ -59,7 +59,7 @@ Public Class PP_RadResultView
                 divMessage.InnerText = "Patient ID Not Linked"
                 _genFun.RunScript(Me, "ShowMessage();", True)
             End If
-            _genFun.RunScript(Me, "SetDataTable();" & "SetBackground('" & HttpUtility.JavaScriptStringEncode(hidbmslno.Value.Trim.ToString) & "');", False)
+            _genFun.RunScript(Me, "SetDataTable();" & "SetBackground('" & HttpUtility.JavaScriptStringEncode(hidbmslno.Value.Trim) & "');", False)
         End If
 
     End Sub
@@ -82,8 +82,7 @@ Public Class PP_RadResultView
 
             If Not IsNothing(_dt) Then
                 If _dt.Rows.Count > 0 Then
-                    Dim _arrDra() As DataRow
-                    _arrDra = _dt.Select()
+                    Dim _arrDra() As DataRow = _dt.Select()
                     ViewState("_DistributedDB") = _arrDra(0).Item("PSC_DISTRIBUTED")
                     ViewState("_DrViewEnabled") = _arrDra(0).Item("PSC_RESULTAFTERDRVIEW")
                 End If
@@ -96,8 +95,7 @@ Public Class PP_RadResultView
     Private Sub FillPatient()
         Try
             Dim _bizPortal As New PortalUserBLL
-            Dim _dtPatientData As New DataTable
-            _dtPatientData = _bizPortal.GetLinkedPatients(CType(Session.Item("PortalUserCode"), Long))
+            Dim _dtPatientData As DataTable = _bizPortal.GetLinkedPatients(CType(Session.Item("PortalUserCode"), Long))
             cmbPatient.Items.Clear()
             If _dtPatientData.Select("PPN_ACTIVE=1").Length > 0 Then
                 Dim _dtView As DataTable = _dtPatientData.Select("PPN_ACTIVE=1").CopyToDataTable
@@ -134,7 +132,7 @@ Public Class PP_RadResultView
         End If
 
         _dtList = (New PortalUserBLL).GetRadiologyResultBillsData _
-            (strPtNo, strPtType, CType((Session.Item("PortalUserCode")), Integer), cmbHospital.SelectedValue _
+            (strPtNo, strPtType, CType(Session.Item("PortalUserCode"), Integer), cmbHospital.SelectedValue _
             )
         ViewState("BillDetails") = _dtList
         If Not IsNothing(_dtList) Then
@@ -158,7 +156,7 @@ Public Class PP_RadResultView
         lblptname.InnerText = ""
         rptTest.DataSource = Nothing
         rptTest.DataBind()
-        If cmbPatient.SelectedValue.ToString.Trim.StartsWith("M", StringComparison.Ordinal) And cmbPatient.SelectedValue.ToString.Trim.Length < 10 Then
+        If cmbPatient.SelectedValue.Trim.StartsWith("M", StringComparison.Ordinal) And cmbPatient.SelectedValue.Trim.Length < 10 Then
             divMessage.InnerText = "Patient ID Not Linked"
             _genFun.RunScript(Me, "ShowMessage();", True)
         End If
@@ -229,9 +227,8 @@ Public Class PP_RadResultView
             End If
         Next
         Dim _result = (New PortalUserBLL).UpdateTestResultView(dt, "N", "")
-        If TypeOf (_result) Is Boolean AndAlso CBool(_result) = True Then
-            Dim args As String = ""
-            args = "../Radiology/RadiologyResultPrintPreview.aspx?Page=ResultPreview&PrintStat=N"
+        If TypeOf _result Is Boolean AndAlso CBool(_result) Then
+            Dim args As String = "../Radiology/RadiologyResultPrintPreview.aspx?Page=ResultPreview&PrintStat=N"
             Session.Item("PrintData") = dt
             Session.Item("LbCode") = (New LabResultBLL).GetLabOutLet(Session.Item("HoCode").ToString.Trim).Trim
             If dt.Rows.Count > 0 Then
@@ -251,8 +248,7 @@ Public Class PP_RadResultView
             Dim _bizHOSPITAL As New HospitalBLL
             Dim _mulHospital As New MultiHospitalBLL
             Dim _criHospital As New Criteria
-            Dim _dtoHospital As New HospitalDto
-            _dtoHospital = _bizHOSPITAL.Retrieve(_criHospital)(0)
+            Dim _dtoHospital As HospitalDto = _bizHOSPITAL.Retrieve(_criHospital)(0)
             _criHospital.Add("Active", "=", "Y", "")
             cmbHospital.DataSource = _mulHospital.RetrieveAsDt(_criHospital)
             cmbHospital.DataTextField = "MultiHospitalName"
@@ -294,7 +290,7 @@ Public Class PP_RadResultView
                     ClearControls()
                     FillRepeater()
                     _genFun.RunScript(Me, "LoadFirst();", False)
-                    _genFun.RunScript(Me, "SetDataTable();" & "SetBackground('" & HttpUtility.JavaScriptStringEncode(hidbmslno.Value.Trim.ToString) & "')", False)
+                    _genFun.RunScript(Me, "SetDataTable();" & "SetBackground('" & HttpUtility.JavaScriptStringEncode(hidbmslno.Value.Trim) & "')", False)
 
                 Else
                     Session.Item("HoCode") = _prevHospital
@@ -305,14 +301,14 @@ Public Class PP_RadResultView
                 ClearControls()
                 FillRepeater()
                 _genFun.RunScript(Me, "LoadFirst();", False)
-                _genFun.RunScript(Me, "SetDataTable();" & "SetBackground('" & HttpUtility.JavaScriptStringEncode(hidbmslno.Value.Trim.ToString) & "')", False)
+                _genFun.RunScript(Me, "SetDataTable();" & "SetBackground('" & HttpUtility.JavaScriptStringEncode(hidbmslno.Value.Trim) & "')", False)
             End If
         Else
             FillPatient()
             ClearControls()
             FillRepeater()
             _genFun.RunScript(Me, "LoadFirst();", False)
-            _genFun.RunScript(Me, "SetDataTable();" & "SetBackground('" & HttpUtility.JavaScriptStringEncode(hidbmslno.Value.Trim.ToString) & "')", False)
+            _genFun.RunScript(Me, "SetDataTable();" & "SetBackground('" & HttpUtility.JavaScriptStringEncode(hidbmslno.Value.Trim) & "')", False)
         End If
     End Sub
 
