@@ -125,11 +125,7 @@ Public Class PP_RadResultView
         Else
             strPtNo = cmbPatient.SelectedValue
         End If
-        If cmbPttype.SelectedIndex > 0 Then
-            strPtType = cmbPttype.SelectedValue
-        Else
-            strPtType = cmbPttype.SelectedValue
-        End If
+        strPtType = cmbPttype.SelectedValue
 
         _dtList = (New PortalUserBLL).GetRadiologyResultBillsData _
             (strPtNo, strPtType, CType(Session.Item("PortalUserCode"), Integer), cmbHospital.SelectedValue _
@@ -279,7 +275,6 @@ Public Class PP_RadResultView
                 Session.Item("HoCode") = cmbHospital.SelectedValue
                 _result = (New PortalUserBLL).ValidateAndInsertUser(Session.Item("Uname").ToString.Trim, Session.Item("Pwd").ToString.Trim)
                 If _result.PunCode <> 0 Then
-                    Session.Add("PortalUserCode", _result.PunCode)
                     Session.Add("PortalUserCode", _result.PunCode)
                     Session.Add("PortalUserName", _result.UserName)
                     Session.Add("PortalPatient", _result.PatientNo)
