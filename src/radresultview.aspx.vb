@@ -241,10 +241,10 @@ Public Class PP_RadResultView
 
     Private Sub LoadHospital()
         Try
-            Dim _bizHOSPITAL As New HospitalBLL
+            Dim _bizHospital As New HospitalBLL
             Dim _mulHospital As New MultiHospitalBLL
             Dim _criHospital As New Criteria
-            Dim _dtoHospital As HospitalDto = _bizHOSPITAL.Retrieve(_criHospital)(0)
+            Dim _dtoHospital As HospitalDto = _bizHospital.Retrieve(_criHospital)(0)
             _criHospital.Add("Active", "=", "Y", "")
             cmbHospital.DataSource = _mulHospital.RetrieveAsDt(_criHospital)
             cmbHospital.DataTextField = "MultiHospitalName"
